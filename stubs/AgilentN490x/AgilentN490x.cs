@@ -32,6 +32,7 @@ namespace Agilent.AgilentN490x.Interop
     {
         readonly AgilentN490xSystem system = new();
         readonly AgilentN490xCollection<IAgilentN490xED> eds = new(new() { ["ED1"] = new AgilentN490xED() });
+        readonly AgilentN490xJitter jitter = new();
 
         public AgilentN490x() { Identity = new AgilentN490xIdentity(this); }
 
@@ -40,6 +41,7 @@ namespace Agilent.AgilentN490x.Interop
         public IviDriverUtility Utility { get; } = new();
         public AgilentN490xSystem System => Connected(system);
         public AgilentN490xCollection<IAgilentN490xED> EDs => Connected(eds);
+        public AgilentN490xJitter Jitter => Connected(jitter);
 
         // The instrument's own parts answer only once Initialize has connected.
         internal T Connected<T>(T part) =>
@@ -73,6 +75,9 @@ namespace Agilent.AgilentN490x.Interop
     public class AgilentN490xSystem
     {
         public string SerialNumber => "SIMULATED";
+
+        // Go runs to its end at once in simulation, so no operation is left to wait for.
+        public void WaitForOperationComplete(int MaxTimeMilliseconds) { }
     }
 
     public class AgilentN490xCollection<T>(Dictionary<string, T> items)
@@ -123,6 +128,79 @@ namespace Agilent.AgilentN490x.Interop
             double bits = sinceRead.Elapsed.TotalSeconds * SimulatedBitsPerSecond, errors = 0;
             sinceRead.Restart();
             return bits > 0 ? errors / bits : 0;
+        }
+    }
+
+    public enum AgilentN490xMeasurementEnum
+    {
+        AgilentN490xMeasurementJitterCharacterization,
+        AgilentN490xMeasurementEnumJitterTolJ,
+    }
+
+    public enum AgilentN490xJitterSearchAlgorithmEnum
+    {
+        AgilentN490xJitterSearchAlgorithmAutomatic,
+        AgilentN490xJitterSearchEnumJTIF,
+    }
+
+    public class AgilentN490xJitter
+    {
+        // Both kinds the programs ask for run as a jitter characterization measurement.
+        public IAgilentN490xJCharacterizationMeasurement CreateMeasurement(AgilentN490xMeasurementEnum Measurement) =>
+            new AgilentN490xJCharacterizationMeasurement();
+    }
+
+    public interface IAgilentN490xJCharacterizationMeasurement
+    {
+        AgilentN490xJitterSearchAlgorithmEnum SearchAlgorithm { get; set; }
+        double TargetBERConfidence { get; set; }
+        long NumberOfBits { get; set; }
+        long NumberOfErrors { get; set; }
+        double DUTRelaxTime { get; set; }
+        void GenerateFrequencyList(double StartFrequency, double StopFrequency, int Points);
+        void Go();
+        bool Passed();
+        void Close();
+    }
+
+    public class AgilentN490xJCharacterizationMeasurement : IAgilentN490xJCharacterizationMeasurement
+    {
+        readonly List<double> frequencies = new();
+        bool? passed;
+
+        public AgilentN490xJitterSearchAlgorithmEnum SearchAlgorithm { get; set; }
+        public double TargetBERConfidence { get; set; }
+        public long NumberOfBits { get; set; }
+        public long NumberOfErrors { get; set; }
+        public double DUTRelaxTime { get; set; }
+
+        // Log spaced: each frequency is (stop/start)^(1/(points-1)) times the one before.
+        public void GenerateFrequencyList(double StartFrequency, double StopFrequency, int Points)
+        {
+            if (Points < 2 || StartFrequency <= 0 || StopFrequency <= StartFrequency)
+                throw new ArgumentException("A frequency list needs 2 or more points and 0 < start < stop.");
+            double step = Math.Pow(StopFrequency / StartFrequency, 1.0 / (Points - 1));
+            frequencies.Clear();
+            frequencies.AddRange(Enumerable.Range(0, Points).Select(i => StartFrequency * Math.Pow(step, i)));
+        }
+
+        // A point passes when the errors in NumberOfBits bits stay within NumberOfErrors.
+        public void Go()
+        {
+            if (frequencies.Count == 0)
+                throw new InvalidOperationException("No frequency list: call GenerateFrequencyList before Go.");
+            passed = frequencies.All(frequency => CountErrors(frequency, NumberOfBits) <= NumberOfErrors);
+        }
+
+        // The simulated device under test is error-free at every frequency.
+        static long CountErrors(double frequency, long bits) => 0;
+
+        public bool Passed() => passed ?? throw new InvalidOperationException("The measurement has not run: call Go first.");
+
+        public void Close()
+        {
+            frequencies.Clear();
+            passed = null;
         }
     }
 }

@@ -28,4 +28,14 @@ public class ProgramTests
         Assert.EndsWith("Press Enter to Exit ", output);
         Assert.DoesNotContain("Exception Error:", output);
     }
+
+    [Fact]
+    public void JitterCharacterizationPasses()
+    {
+        string output = Run("JitterMeasurement");
+        Assert.Contains("Set Value = AgilentN490xJitterSearchAlgorithmAutomatic", output);
+        Assert.Contains("Pass/Fail: True", output);
+        Assert.Contains("Driver Closed.", output);
+        Assert.DoesNotContain("Exception Error:", output);
+    }
 }

@@ -20,4 +20,13 @@ Public Class ProgramTests
         Assert.DoesNotContain("Exception Error:", output)
     End Sub
 
+    <Fact>
+    Public Sub JitterToleranceTestPasses()
+        Dim output As String = Run("App")
+        Assert.Contains("Set Value = AgilentN490xJitterSearchEnumJTIF", output)
+        Assert.Contains("Pass/Fail: True", output)
+        Assert.Contains("Closing initialized driver...", output)
+        Assert.DoesNotContain("Exception Error:", output)
+    End Sub
+
 End Class
