@@ -42,7 +42,7 @@ Module Module1
             meas = datainIn.Measurement.ErrorRatio.ReadDelta
             System.Console.WriteLine("BER-Delta: " & meas.ToString)
 
-            ReadInstruemtError(agDrvr)
+            ReadInstrumentError(agDrvr)
 
         Catch ex As Exception
             System.Console.WriteLine()
@@ -65,7 +65,7 @@ Module Module1
 
     End Sub
 
-    Sub ReadInstruemtError(ByVal agDrvr As IIviDriver)
+    Sub ReadInstrumentError(ByVal agDrvr As IIviDriver)
 
         'Read error queue, display
         Dim num As Object
