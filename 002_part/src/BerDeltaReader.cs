@@ -25,7 +25,7 @@ class BerDeltaReader
 			long count = driver.EDs.Count;
 			Console.WriteLine("EDs->Count: " + count.ToString());
 
-			ed = (Agilent.AgilentN490x.Interop.IAgilentN490xED)driver.EDs["ED1"];
+			ed = driver.EDs["ED1"];
 			edDataIn = ed.Input.DataIns["EDDataIn1"];
 
 			double curBerDelta = edDataIn.Measurement.ErrorRatio.ReadDelta();
