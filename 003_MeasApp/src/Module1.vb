@@ -48,10 +48,10 @@ Module Module1
 
             Meas.Close()
 
-		Catch Exception1 As System.Exception
+		Catch ex As System.Exception
 			Console.WriteLine()
 			Console.WriteLine("Exception Error:")
-			Console.WriteLine("  " & Exception1.Message)
+			Console.WriteLine("  " & ex.Message)
 		End Try
 
 		' close the driver
